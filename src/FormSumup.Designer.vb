@@ -455,6 +455,7 @@ Partial Class FormSumup
         '
         'TabPage3
         '
+        Me.TabPage3.Controls.Add(Me.LabelHilfe)
         Me.TabPage3.Location = New System.Drawing.Point(4, 22)
         Me.TabPage3.Name = "TabPage3"
         Me.TabPage3.Padding = New System.Windows.Forms.Padding(3)

@@ -22,7 +22,7 @@ Public Class Sumup
 
     Public Event PurchaseFailed(message As String) Implements InterfacePaymentProvider.PurchaseFailed
     Public Event PurchaseOK(amount As Decimal) Implements InterfacePaymentProvider.PurchaseOK
-    Public Event PurchaseTimeout(amount As Decimal) Implements InterfacePaymentProvider.PurchaseTimeout
+    Public Event PurchaseTimeout() Implements InterfacePaymentProvider.PurchaseTimeout
 
     Public Sub Balance() Implements InterfacePaymentProvider.Balance
 
@@ -118,7 +118,7 @@ Public Class Sumup
         current_currency = currency
     End Sub
 
-    Public Function Read(requestURL As String) As String Implements InterfacePaymentProvider.Read
+    Public Function Read(requestURL As String) As String
         Dim logURL As String = requestURL
         Dim secretPos As Integer = InStr(logURL, "CLIENT_SECRET=")
         If secretPos > 0 Then logURL = Left(logURL, secretPos - 1) & "CLIENT_SECRET=***"

@@ -203,13 +203,13 @@ Implements InterfacePaymentProvider
 
     End Sub
 
-    Public Sub OpenPaymentLink(amount As Decimal, currency As String) Implements InterfacePaymentProvider.OpenPaymentLink
+    Public Sub OpenPaymentLink(amount As Decimal, currency As String)
         Dim link As String
         link = BuildIntraSellPaymentLink(amount)
         Process.Start(link)
     End Sub
 
-    Public Sub SetAmount(amount As Decimal, currency As String)
+    Public Sub SetAmount(amount As Decimal, currency As String) Implements InterfacePaymentProvider.SetAmount
         current_amount = amount
         current_currency = currency
         BuildQRCode()
