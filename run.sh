@@ -4,7 +4,7 @@
 set -euo pipefail
 cd "$(dirname "$0")"
 
-packages="mono-runtime libmono-system-windows-forms4.0-cil libmono-system-xml-linq4.0-cil mono-devel libgdiplus xvfb"
+packages="mono-runtime libmono-system-windows-forms4.0-cil libmono-system-xml-linq4.0-cil mono-devel libgdiplus xvfb mosquitto mosquitto-clients"
 missing=""
 for p in $packages; do dpkg -s "$p" >/dev/null 2>&1 || missing="$missing $p"; done
 if [ -n "$missing" ]; then
@@ -20,6 +20,12 @@ trap 'for c in "${children[@]}"; do kill "$c" 2>/dev/null || true; done' EXIT
 if [ -z "${DISPLAY:-}" ]; then
     Xvfb :97 -screen 0 1024x768x24 -nolisten tcp >/dev/null 2>&1 & children+=($!)
     export DISPLAY=:97
+    sleep 1
+fi
+
+if ! (echo >/dev/tcp/127.0.0.1/1883) 2>/dev/null; then
+    printf 'listener 1883 127.0.0.1\nallow_anonymous true\n' > /tmp/sumup-mosquitto.conf
+    mosquitto -c /tmp/sumup-mosquitto.conf >/dev/null 2>&1 & children+=($!)
     sleep 1
 fi
 

@@ -344,7 +344,7 @@ Public Class FormSumup
 
         Dim paymentLink As String
 
-        password = String.Format("mandant={0}&affiliate-key={1}&app-id={2}&total={3}&total={4}&title={5}&receipt-mobilephone={6}&receipt-mobilephone={7}",
+        password = String.Format("mandant={0}&affiliate-key={1}&app-id={2}&total={3}&total={4}&title={5}&receipt-mobilephone={6}&receipt-email={7}",
            mandant, affiliateKey, appId, total, total, title, phone, email)
 
         paymentLink = "https://talsavik.net/sumup/StartPayment.aspx?" & password

@@ -1,4 +1,5 @@
 Imports IntraSell_DLL
+Imports IntraSell_MQTT
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
@@ -9,6 +10,9 @@ Public Module Helpers
 
     ''' <summary>Starts from no stored settings, host variables, log or registered provider; then stores the pairs given.</summary>
     Public Sub Fresh(ParamArray keyValues As String())
+        For Each open As Form In Application.OpenForms.Cast(Of Form)().ToList()
+            open.Dispose()
+        Next
         For Each name As String In {"settings.txt", "vars.txt", "Sumup.log"}
             File.Delete(Path.Combine(Folder, name))
         Next
@@ -71,3 +75,35 @@ Public Module Helpers
         Return form
     End Function
 End Module
+
+''' <summary>The phone app: its own MQTT connection, taking the mandant's payment requests and replying.</summary>
+Public Class Phone
+    Implements IDisposable
+    Public ReadOnly Requests As New List(Of String)
+    Private ReadOnly mqtt As New ucMqttSubscriber()
+    Private ReadOnly mandant As String
+
+    Public Sub New(mandant As String)
+        Me.mandant = mandant
+        AddHandler mqtt.NewCommandDetected, Sub(topic As String, command As String)
+                                                SyncLock Requests
+                                                    Requests.Add(command)
+                                                End SyncLock
+                                            End Sub
+        mqtt.Konfiguriere("phone-test", mandant, mandant & "/sumup/request_payment")
+        PumpUntil(Function() False, 300)
+    End Sub
+
+    Public Function WaitForRequest() As Newtonsoft.Json.Linq.JObject
+        Assert.True(PumpUntil(Function() Requests.Count > 0), "no payment request")
+        Return Newtonsoft.Json.Linq.JObject.Parse(Requests.Last())
+    End Function
+
+    Public Sub Reply(text As String)
+        mqtt.SendMessage(mandant & "/sumup/response_payment", text)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        mqtt.Dispose()
+    End Sub
+End Class
