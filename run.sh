@@ -29,6 +29,11 @@ if ! (echo >/dev/tcp/127.0.0.1/1883) 2>/dev/null; then
     sleep 1
 fi
 
+if ! (echo >/dev/tcp/127.0.0.1/62128) 2>/dev/null; then
+    mono stubs/Bridge/bin/Debug/net48/Bridge.exe > bridge.log 2>&1 & children+=($!)
+    for _ in $(seq 50); do (echo >/dev/tcp/127.0.0.1/62128) 2>/dev/null && break; sleep 0.2; done
+fi
+
 case "${1:-}" in
 test)
     cd tests/Sumup.Tests/bin/Debug/net48
