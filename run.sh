@@ -29,8 +29,9 @@ if ! (echo >/dev/tcp/127.0.0.1/1883) 2>/dev/null; then
     sleep 1
 fi
 
+export BRIDGE_LOG="$PWD/bridge.log"
 if ! (echo >/dev/tcp/127.0.0.1/62128) 2>/dev/null; then
-    mono stubs/Bridge/bin/Debug/net48/Bridge.exe > bridge.log 2>&1 & children+=($!)
+    mono stubs/Bridge/bin/Debug/net48/Bridge.exe > "$BRIDGE_LOG" 2>&1 & children+=($!)
     for _ in $(seq 50); do (echo >/dev/tcp/127.0.0.1/62128) 2>/dev/null && break; sleep 0.2; done
 fi
 

@@ -265,6 +265,9 @@ Public Class FormSumup
 
                 qrcode_buildpaymentLink = qrcode.RenderQrCode(link)
                 PictureBoxQRCodePaymentLink.BackgroundImage = qrcode_buildpaymentLink
+            ElseIf CBool(If(settings.Read(SumupSettings.SUMUP_SOLO_INTEGRATION), "False")) Then
+                provider = New SumupSoloIntegration(Me.UcMqttSubscriber1)
+                PaymentProviderRegistry.RegisterPaymentProvider(provider)
             Else
                 provider = New Sumup()
 

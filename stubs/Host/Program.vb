@@ -1,10 +1,31 @@
 ' Stand-in for the host (point-of-sale) program that loads the plug-in: it opens FormSumup and a
 ' checkout window with the payment button of every provider that the plug-in registered.
+Imports System.Net
 Imports IntraSell_DLL
 Imports Sumup
 
+''' <summary>Sends a request for another address to target, keeping its path and query.</summary>
+Public Class LocalRedirect
+    Implements IWebRequestCreate
+    Private ReadOnly target As String
+
+    Public Sub New(target As String)
+        Me.target = target
+    End Sub
+
+    Public Function Create(uri As Uri) As WebRequest Implements IWebRequestCreate.Create
+        Return WebRequest.Create(target & uri.PathAndQuery)
+    End Function
+End Class
+
 Public Module Program
+    ''' <summary>The SumUp REST API cannot be reached here: its requests go to the stand-in on this machine.</summary>
+    Public Sub RedirectSumupApi()
+        WebRequest.RegisterPrefix("https://api.sumup.com/", New LocalRedirect("http://localhost:62128"))
+    End Sub
+
     Public Sub Main()
+        RedirectSumupApi()
         Dim settingsWindow As New FormSumup()
         settingsWindow.Show()
         Application.Run(BuildCheckout())

@@ -10,14 +10,6 @@ Public Class StatusPollingTests
         End Using
     End Sub
 
-    ''' <summary>Sends the requests that start with prefix to a closed port.</summary>
-    Private Class Unreachable
-        Implements IWebRequestCreate
-        Public Function Create(uri As Uri) As WebRequest Implements IWebRequestCreate.Create
-            Return WebRequest.Create("http://localhost:9/")
-        End Function
-    End Class
-
     Private Shared Function Pay(form As FormSumup, amount As String) As String
         Find(Of TextBox)(form, "TextBoxAmount").Text = amount
         Dim status As Label = Find(Of Label)(form, "LabelStatus1")
@@ -35,7 +27,7 @@ Public Class StatusPollingTests
         CallBridge("callback.aspx?caller=IntraSell&command=LoginSumup&CLIENT_ID=c5&CLIENT_SECRET=s5")
         CallBridge("ConfirmPayment.aspx?amount=5.50&currency=EUR&status=SUCCESSFUL")
         CallBridge("ConfirmPayment.aspx?amount=6.60&currency=EUR&status=FAILED")
-        WebRequest.RegisterPrefix(Bridge & "callback.aspx?caller=IntraSell&command=TransactionStatus&amount=1,11", New Unreachable())
+        WebRequest.RegisterPrefix(Bridge & "callback.aspx?caller=IntraSell&command=TransactionStatus&amount=1,11", New Host.LocalRedirect("http://localhost:9"))
         Using form As FormSumup = OpenForm()
             Find(Of TabControl)(form, "TabControl1").SelectedIndex = 1
             Assert.Equal("Erfolgreich bezahlt!", Pay(form, "5,50"))
