@@ -156,16 +156,18 @@ Public Class ucMqttSubscriber
         OnUiThread(Sub() labelState.Text = text)
     End Sub
 
+    ''' <summary>Ends the connection; the reader thread sees it is no longer the current one and stays quiet.</summary>
     Private Sub Close()
-        If client Is Nothing Then Return
+        Dim closing As TcpClient = client
+        If closing Is Nothing Then Return
+        client = Nothing
         pingTimer?.Dispose()
         Try
             If connected Then Send(&HE0, New List(Of Byte))
         Catch ex As Exception
         End Try
         connected = False
-        client.Close()
-        client = Nothing
+        closing.Close()
     End Sub
 
     Protected Overrides Sub Dispose(disposing As Boolean)
