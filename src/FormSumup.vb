@@ -141,6 +141,7 @@ Public Class FormSumup
             sumupClient.Purchase(amount, "EUR")
 
         Catch ex As Exception
+            Me.Cursor = Cursors.Default
             ModuleMessages.HandleAppError(ex, Nothing, False)
         End Try
     End Sub
@@ -219,11 +220,11 @@ Public Class FormSumup
     End Sub
 
     Private Sub sumupClient_PurchaseTimeout()
-        LabelStatus.Text = "Transaktion Timeout!"
-        LabelStatus.ForeColor = Color.Red
-
-        CopyLabelStatus()
         LabelStatus.Invoke(Sub()
+                               LabelStatus.Text = "Transaktion Timeout!"
+                               LabelStatus.ForeColor = Color.Red
+
+                               CopyLabelStatus()
                                Me.Cursor = Cursors.Default
                            End Sub)
 
@@ -322,6 +323,7 @@ Public Class FormSumup
             sumupProvider.Purchase(amount, "EUR")
 
         Catch ex As Exception
+            Me.Cursor = Cursors.Default
             ModuleMessages.HandleAppError(ex, Nothing, False)
         End Try
     End Sub
@@ -330,28 +332,32 @@ Public Class FormSumup
         ' Starts an SDK purchase first, then opens the browser link.
         Me.ButtonTestSDK_Click(Nothing, Nothing)
 
-        'Pay with Link
+        Try
+            'Pay with Link
 
-        Dim mandant As String = settings.Read("SUMUP.MANDANT")
-        Dim amount As Decimal = Decimal.Parse(TextBoxAmount.Text)
-        Dim affiliateKey As String = settings.Read("SUMUP.AFFILIATE_KEY")
+            Dim mandant As String = settings.Read("SUMUP.MANDANT")
+            Dim amount As Decimal = Decimal.Parse(TextBoxAmount.Text)
+            Dim affiliateKey As String = settings.Read("SUMUP.AFFILIATE_KEY")
 
-        Dim appId As String = "YOUR_APP_ID"
-        Dim password As String
+            Dim appId As String = "YOUR_APP_ID"
+            Dim password As String
 
-        ' Forces a dot decimal separator. For example, 5,50 becomes "5.50".
-        Dim total As String = amount.ToString().Replace(",", ".")
-        Dim title As String = "IntraSell Kassa"
-        Dim phone As String = "+431234567890"
-        Dim email As String = "payment@talsavik.net"
+            ' Forces a dot decimal separator. For example, 5,50 becomes "5.50".
+            Dim total As String = amount.ToString().Replace(",", ".")
+            Dim title As String = "IntraSell Kassa"
+            Dim phone As String = "+431234567890"
+            Dim email As String = "payment@talsavik.net"
 
-        Dim paymentLink As String
+            Dim paymentLink As String
 
-        password = String.Format("mandant={0}&affiliate-key={1}&app-id={2}&total={3}&total={4}&title={5}&receipt-mobilephone={6}&receipt-email={7}",
-           mandant, affiliateKey, appId, total, total, title, phone, email)
+            password = String.Format("mandant={0}&affiliate-key={1}&app-id={2}&amount={3}&total={4}&title={5}&receipt-mobilephone={6}&receipt-email={7}",
+               mandant, affiliateKey, appId, total, total, title, phone, email)
 
-        paymentLink = "https://talsavik.net/sumup/StartPayment.aspx?" & password
-        System.Diagnostics.Process.Start(paymentLink)
+            paymentLink = "https://talsavik.net/sumup/StartPayment.aspx?" & password
+            System.Diagnostics.Process.Start(paymentLink)
+        Catch ex As Exception
+            ModuleMessages.HandleAppError(ex, Nothing, False)
+        End Try
 
     End Sub
 

@@ -72,6 +72,7 @@ Public Class Sumup
     Public Sub InitProvider() Implements InterfacePaymentProvider.InitProvider
         TEST_MODE = settings.read("SUMUP.TEST_MODE")
         If TEST_MODE Then CALLBACK_URL = CALLBACK_URL_TEST Else CALLBACK_URL = CALLBACK_URL_LIVE
+        RemoveHandler timer.Tick, AddressOf StartPurchaseInBackground
         AddHandler timer.Tick, AddressOf StartPurchaseInBackground
     End Sub
 
@@ -124,11 +125,11 @@ Public Class Sumup
         If secretPos > 0 Then logURL = Left(logURL, secretPos - 1) & "CLIENT_SECRET=***"
         ModuleLog.WriteLog("Call url " & logURL)
         Dim request As WebRequest = Net.HttpWebRequest.Create(requestURL)
-        Dim response As WebResponse = request.GetResponse()
-        Dim sr As New StreamReader(response.GetResponseStream())
-
-
-        Return sr.ReadToEnd()
+        Using response As WebResponse = request.GetResponse()
+            Using sr As New StreamReader(response.GetResponseStream())
+                Return sr.ReadToEnd()
+            End Using
+        End Using
     End Function
 
     Private Function TransactionStatusRequest(amount As Decimal, currency As String) As String

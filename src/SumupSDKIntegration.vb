@@ -2,6 +2,7 @@ Imports System.Drawing
 Imports IntraSell_DLL
 Imports IntraSell_MQTT
 Imports QRCoder
+Imports System.Text.RegularExpressions
 
 Public Class SumupSDKIntegration
 Implements InterfacePaymentProvider
@@ -107,7 +108,7 @@ Implements InterfacePaymentProvider
 
         If command.ToLower.Contains("success") Then
 
-            If command.Contains(current_amount.ToString.Replace(",", ".")) Then
+            If Regex.IsMatch(command, "(?<![\d.])" & Regex.Escape(current_amount.ToString.Replace(",", ".")) & "(?!\.?\d)") Then
 
                 RaiseEvent PurchaseOK(current_amount)
             Else

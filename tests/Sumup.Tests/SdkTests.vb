@@ -39,9 +39,12 @@ Public Class SdkTests
         Fresh("SUMUP.MANDANT", "m7")
         Using phone As New Phone("m7"), form As FormSumup = OpenForm()
             Find(Of TabControl)(form, "TabControl1").SelectedIndex = 1
-            ' The link's own Process.Start(url) throws under Mono; the request has gone out before it.
-            Record.Exception(Sub() Find(Of Button)(form, "ButtonTestLink").PerformClick())
+            Dim button As Button = Find(Of Button)(form, "ButtonTestLink")
+            ClosingDialogs(form, Sub() button.PerformClick())
             Assert.Contains("&amount=5.50&", phone.WaitForRequest()("sumupPaymentLink").ToString())
+
+            Find(Of TextBox)(form, "TextBoxAmount").Text = "abc"
+            ClosingDialogs(form, Sub() Assert.Null(Record.Exception(Sub() button.PerformClick())))
         End Using
     End Sub
 
