@@ -53,12 +53,10 @@ Public Class FormSumup
             content = objResponse.ReadToEnd()
             objResponse.Close()
         Catch ex As System.Net.WebException
-            Dim wc As System.Net.WebException = ex
-
-            If wc.Status = System.Net.WebExceptionStatus.Timeout Then
+            If ex.Status = System.Net.WebExceptionStatus.Timeout Then
                 content = "Error: The request has timed out"
             Else
-                content = "Error: " & wc.Message
+                content = "Error: " & ex.Message
             End If
         End Try
 
@@ -81,9 +79,6 @@ Public Class FormSumup
                 ' Both mandant boxes show the same key. TextBoxMandant1 sits on the settings tab
                 ' and TextBoxMandant on the pay tab.
                 TextBoxMandant.Text = settings.Read("SUMUP.MANDANT")
-
-                Dim s As String = settings.Read("SUMUP.MANDANT")
-                TextBoxMandant.Text = s
 
                 Try
                     ' A missing or unreadable autostart variable is ignored here, so it raises no
@@ -262,10 +257,7 @@ Public Class FormSumup
                 ' A fixed amount of 12.3 is used only to render the payment-link QR code. That
                 ' PictureBox is hidden in the designer.
                 Dim link As String = CType(provider, SumupSDKIntegration).BuildPaymentLink(12.3D)
-                Dim qrcode_buildpaymentLink As Object
-
-                qrcode_buildpaymentLink = qrcode.RenderQrCode(link)
-                PictureBoxQRCodePaymentLink.BackgroundImage = qrcode_buildpaymentLink
+                PictureBoxQRCodePaymentLink.BackgroundImage = qrcode.RenderQrCode(link)
             ElseIf CBool(If(settings.Read(SumupSettings.SUMUP_SOLO_INTEGRATION), "False")) Then
                 provider = New SumupSoloIntegration(Me.UcMqttSubscriber1)
                 PaymentProviderRegistry.RegisterPaymentProvider(provider)
@@ -298,8 +290,7 @@ Public Class FormSumup
 
     Private Sub TextBoxMandant_Validated(sender As Object, e As EventArgs) Handles TextBoxMandant.Validated
         Try
-            Dim s As String = TextBoxMandant.Text
-            settings.Write("SUMUP.MANDANT", s)
+            settings.Write("SUMUP.MANDANT", TextBoxMandant.Text)
         Catch ex As Exception
 
         End Try
@@ -340,7 +331,7 @@ Public Class FormSumup
             Dim affiliateKey As String = settings.Read("SUMUP.AFFILIATE_KEY")
 
             Dim appId As String = "YOUR_APP_ID"
-            Dim password As String
+            Dim payParam As String
 
             ' Forces a dot decimal separator. For example, 5,50 becomes "5.50".
             Dim total As String = amount.ToString().Replace(",", ".")
@@ -350,10 +341,10 @@ Public Class FormSumup
 
             Dim paymentLink As String
 
-            password = String.Format("mandant={0}&affiliate-key={1}&app-id={2}&amount={3}&total={4}&title={5}&receipt-mobilephone={6}&receipt-email={7}",
+            payParam = String.Format("mandant={0}&affiliate-key={1}&app-id={2}&amount={3}&total={4}&title={5}&receipt-mobilephone={6}&receipt-email={7}",
                mandant, affiliateKey, appId, total, total, title, phone, email)
 
-            paymentLink = "https://talsavik.net/sumup/StartPayment.aspx?" & password
+            paymentLink = "https://talsavik.net/sumup/StartPayment.aspx?" & payParam
             System.Diagnostics.Process.Start(paymentLink)
         Catch ex As Exception
             ModuleMessages.HandleAppError(ex, Nothing, False)
