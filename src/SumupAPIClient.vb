@@ -64,7 +64,7 @@ Public Class SumupAPIClient
     Function GetSumupSoloReaderId() As String
         Dim id As String = settings.Read(SumupSettings.SUMUP_MERCHANT_ID)
         Dim bearer As String = settings.Read(SumupSettings.SUMUP_API_SKEY)
-        Dim url As String, call_result As String, Reponse As String
+        Dim url As String, call_result As String, responseText As String
         url = String.Format("https://api.sumup.com/v0.1/merchants/{0}/readers",
                                            id)
         Dim request As WebRequest = WebRequest.Create(url)
@@ -80,16 +80,16 @@ Public Class SumupAPIClient
 
 
             Dim readStream As StreamReader = New StreamReader(stream)
-            Reponse = readStream.ReadToEnd
+            responseText = readStream.ReadToEnd
             readStream.Close()
-            call_result = ExractReaderId(Reponse)
+            call_result = ExtractReaderId(responseText)
         Catch wex As WebException
             If wex.Status = WebExceptionStatus.Timeout Then
-                Reponse = "Error: The request has timed out"
+                responseText = "Error: The request has timed out"
             Else
-                Reponse = "Error: " & wex.Message
+                responseText = "Error: " & wex.Message
             End If
-            Return Reponse
+            Return responseText
         End Try
         Return call_result
     End Function
@@ -97,7 +97,7 @@ Public Class SumupAPIClient
     '''GET /merchants/{merchant_id}/readers Daraus gewinnt man die reader-id, die für die checkout calls für Solo erforderlich ist!
     ''' </summary>
     ''' <returns></returns>
-    Function ExractReaderId(json As String) As String
+    Function ExtractReaderId(json As String) As String
         Dim obj As JObject
         Dim Reader_id As String
 
